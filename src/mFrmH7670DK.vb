@@ -413,7 +413,8 @@ Public Class mFrmH7670DK
             '画面表示
             .ShowDialog()
             ' ShowDialog blocks until the child form closes. Closing this form afterwards ends
-            ' Application.Run.
+            ' Application.Run. Mono ignores Close on a disabled form, so it is enabled first.
+            Me.Enabled = True
             Me.Close()              ' add 2015/04/13
         End With
 
