@@ -390,6 +390,22 @@ Public Class Frmプリント範囲
                 RaiseEvent Frmプリント範囲_Out(intKey)
         End Select
 
+        Call sub画面_Activate()
+
+    End Sub
+
+    ''' <summary>
+    ''' ダイアログ・メッセージの後、この画面に入力を戻す（ウィンドウマネージャの無い X では自動で戻らない）。
+    ''' </summary>
+    Private Sub sub画面_Activate()
+
+        If Me.IsDisposed = False AndAlso Me.Visible = True Then
+            Me.Activate()
+            If Me.ActiveControl IsNot Nothing Then
+                Me.ActiveControl.Focus()
+            End If
+        End If
+
     End Sub
 
     ''' <summary>
@@ -400,7 +416,7 @@ Public Class Frmプリント範囲
         Dim strText As String
         Dim intTanto As Integer
 
-        strText = Trim(InputBox("担当者番号を入力してください。（０－６５５３５）", "担当者", Format(glngIni担当者, "00000")))
+        strText = Trim(InputBox("担当者番号（０－６５５３５）", "担当者", Format(glngIni担当者, "00000")))
 
         If Integer.TryParse(strText, Globalization.NumberStyles.None, Nothing, intTanto) AndAlso intTanto <= 65535 Then
             glngIni担当者 = intTanto

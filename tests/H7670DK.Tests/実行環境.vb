@@ -75,6 +75,25 @@ Public Class 実行環境
         End Using
     End Function
 
+    ''' <summary>
+    ''' 画面定義ファイル（無い時は一度起動して既定を書かせる）の送信・保存の行を、このフォルダの下の strSend と
+    ''' strBack（無ければ作る）に向ける。
+    ''' </summary>
+    Public Sub sub画面定義_Set(ByVal strSend As String, ByVal strBack As String, Optional ByVal strDays As String = "365")
+        If Not File.Exists(FncINI("H7670DK_仕訳データ作成.xml")) Then
+            sub起動()
+            Fncウィンドウ待ち(" ")
+            mprcApp.Kill()
+            mprcApp.WaitForExit()
+        End If
+        Directory.CreateDirectory(Path.Combine(mstrDir, strSend))
+        Directory.CreateDirectory(Path.Combine(mstrDir, strBack))
+        Dim xml = FncXml読込(Of H7670DK.mFrmH7670DK.XmlData)("H7670DK_仕訳データ作成.xml")
+        xml.Xml出力ファイル = "Dummy," & Path.Combine(mstrDir, strSend) & ",KEIRI-U,CSV" & New String(","c, 34)
+        xml.Xml保存ファイル = "Dummy," & Path.Combine(mstrDir, strBack) & ",KEIRI-U,CSV," & strDays & New String(","c, 33)
+        subXml書込("H7670DK_仕訳データ作成.xml", xml)
+    End Sub
+
     Public Sub sub起動()
         Dim psi As New ProcessStartInfo("mono", "H7670DK.exe") With {.WorkingDirectory = mstrDir, .UseShellExecute = False}
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
@@ -86,29 +105,33 @@ Public Class 実行環境
         Using prc As Process = Process.Start(psi)
             Dim strOut As String = prc.StandardOutput.ReadToEnd()
             prc.WaitForExit()
-            Return strOut.Trim()
+            Return strOut.TrimEnd(ControlChars.Lf)
         End Using
     End Function
 
     ''' <summary>
-    ''' 名前が strName のウィンドウを待ち、その ID を返す。
+    ''' ウィンドウの ID と名前。blnTop はトップレベルだけ、他は表示中の全コントロール（ラベル・ボタンの文字が名前）。
+    ''' </summary>
+    Private Shared Function Fncウィンドウ一覧(ByVal blnTop As Boolean) As List(Of KeyValuePair(Of Long, String))
+        Return Fncxdotool("search " & If(blnTop, "--maxdepth 1", "--onlyvisible") & " --name """"").Split(ControlChars.Lf).
+            Where(Function(s) s <> "").Select(Function(s) New KeyValuePair(Of Long, String)(CLng(s), Fncxdotool("getwindowname " & s))).ToList()
+    End Function
+
+    ''' <summary>
+    ''' 名前が strName のトップレベルウィンドウを待ち、いちばん新しいものの ID を返す。
     ''' </summary>
     Public Function Fncウィンドウ待ち(ByVal strName As String, Optional ByVal intSec As Integer = 30) As String
         Dim dtEnd As Date = Now.AddSeconds(intSec)
         Do
-            Dim strId As String = Fncxdotool("search --onlyvisible --name ""^" & strName & "$""").Split(ControlChars.Lf).First()
-            If strId <> "" Then Return strId
+            Dim lst = Fncウィンドウ一覧(True).Where(Function(w) w.Value = strName).ToList()
+            If lst.Count > 0 Then Return lst.Max(Function(w) w.Key).ToString()
             Threading.Thread.Sleep(200)
         Loop While Now < dtEnd
         Throw New TimeoutException("window " & strName)
     End Function
 
-    ''' <summary>
-    ''' 表示中の全ウィンドウ（コントロール）の名前。ラベル・ボタン・テキストボックスの文字が入る。
-    ''' </summary>
     Public Function Fnc画面文字() As List(Of String)
-        Return Fncxdotool("search --onlyvisible --name """"").Split(ControlChars.Lf).Where(Function(s) s <> "").
-            Select(Function(s) Fncxdotool("getwindowname " & s)).ToList()
+        Return Fncウィンドウ一覧(False).Select(Function(w) w.Value).ToList()
     End Function
 
     ''' <summary>
