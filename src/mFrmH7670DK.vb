@@ -1671,7 +1671,7 @@ Public Class mFrmH7670DK
                 ' The file name minus folder and suffix is the date; for example,
                 ' 20230601_KEIRI-U.CSV gives 20230601. A matching file whose prefix is not a
                 ' number makes this conversion throw.
-                intDD = Replace(Replace(strFileGetName, strGyoumu & "\", ""), "_" & strFile & "." & strsyuk, "")
+                intDD = Replace(Path.GetFileName(strFileGetName), "_" & strFile & "." & strsyuk, "")
 
                 ' Only files strictly older than the cutoff are deleted.
                 If intDD < intHIDUKE Then
@@ -1682,7 +1682,7 @@ Public Class mFrmH7670DK
 
             For Each strFileGetName In Directory.GetFiles(strGyoumu, "*_" & strFile & ".Work")
 
-                intDD = Replace(Replace(strFileGetName, strGyoumu & "\", ""), "_" & strFile & ".Work", "")
+                intDD = Replace(Path.GetFileName(strFileGetName), "_" & strFile & ".Work", "")
 
                 If intDD < intHIDUKE Then
                     File.Delete(strFileGetName)

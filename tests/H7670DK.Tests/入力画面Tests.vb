@@ -55,7 +55,7 @@ Public Class 入力画面Tests
             env.sub起動()
             env.subキー("shift+F1")
             env.subキー("ctrl+a", "担当者")
-            env.sub入力("abc")
+            env.sub入力("abc", "担当者")
             env.subキー("Return", "担当者")
             Dim lst = env.Fnc画面文字()
             Assert.Contains("担当者番号は０－６５５３５の数字で入力してください。", lst)
@@ -63,7 +63,7 @@ Public Class 入力画面Tests
 
             env.subキー("shift+F1")
             env.subキー("ctrl+a", "担当者")
-            env.sub入力("42")
+            env.sub入力("42", "担当者")
             env.subキー("Return", "担当者")
             Assert.Contains("00042", env.Fnc画面文字())
             env.subキー("F1")

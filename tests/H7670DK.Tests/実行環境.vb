@@ -143,7 +143,8 @@ Public Class 実行環境
         Threading.Thread.Sleep(500)
     End Sub
 
-    Public Sub sub入力(ByVal strText As String)
+    Public Sub sub入力(ByVal strText As String, Optional ByVal strWindow As String = " ")
+        Fncxdotool("windowfocus --sync " & Fncウィンドウ待ち(strWindow))
         Fncxdotool("type --delay 60 """ & strText & """")
         Threading.Thread.Sleep(300)
     End Sub
