@@ -32,6 +32,22 @@ Public Class ClsMaster
         Return dtbWork
 
     End Function
+
+    ''' <summary>
+    ''' SELECT の結果を同じ列名の dtb に加える。読めない時は False。
+    ''' </summary>
+    Protected Function FncDataTable_Add(ByVal dtb As DataTable, ByVal strSQL As String, ByVal ParamArray objPara() As Object) As Boolean
+
+        Dim dtbWork As DataTable = FncSelect(strSQL, objPara)
+
+        If dtbWork Is Nothing Then
+            Return False
+        End If
+
+        dtb.Merge(dtbWork)
+        Return True
+
+    End Function
 End Class
 
 ''' <summary>
@@ -45,21 +61,7 @@ Public Class TENPO
     ''' この会社の店舗と財務コード 1〜3 を dtb（CD, ZAIMU_CD1〜3）に追加する。
     ''' </summary>
     Public Function Fnc財務_DataTable_Get(ByVal dtb As DataTable) As Boolean
-
-        Dim dtbWork As DataTable
-        Dim Row As DataRow
-
-        dtbWork = FncSelect("SELECT CD, ZAIMU_CD1, ZAIMU_CD2, ZAIMU_CD3 FROM TENPO WHERE KAISYA = @P0", mintKAISYA)
-        If dtbWork Is Nothing Then
-            Return False
-        End If
-
-        For Each Row In dtbWork.Rows
-            dtb.Rows.Add(Row("CD"), Row("ZAIMU_CD1"), Row("ZAIMU_CD2"), Row("ZAIMU_CD3"))
-        Next
-
-        Return True
-
+        Return FncDataTable_Add(dtb, "SELECT CD, ZAIMU_CD1, ZAIMU_CD2, ZAIMU_CD3 FROM TENPO WHERE KAISYA = @P0", mintKAISYA)
     End Function
 End Class
 
@@ -74,21 +76,7 @@ Public Class KMF
     ''' この会社の顧客と紹介者を dtb（CD, SYOKAISYA）に追加する。
     ''' </summary>
     Public Function Fnc紹介者_DataTable_Get(ByVal dtb As DataTable) As Boolean
-
-        Dim dtbWork As DataTable
-        Dim Row As DataRow
-
-        dtbWork = FncSelect("SELECT CD, SYOKAISYA FROM KYAKU WHERE KAISYA = @P0", mintKaisya)
-        If dtbWork Is Nothing Then
-            Return False
-        End If
-
-        For Each Row In dtbWork.Rows
-            dtb.Rows.Add(Row("CD"), Row("SYOKAISYA"))
-        Next
-
-        Return True
-
+        Return FncDataTable_Add(dtb, "SELECT CD, SYOKAISYA FROM KYAKU WHERE KAISYA = @P0", mintKaisya)
     End Function
 End Class
 
