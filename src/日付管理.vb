@@ -21,7 +21,7 @@ Public Class 日付管理
         Dim dtStart As Date
         Dim dtEnd As Date
 
-        If FncDate_Get(mintStartDate, dtStart) = False Or FncDate_Get(mintEndDate, dtEnd) = False Then
+        If Fnc開始終了_Get(dtStart, dtEnd) = False Then
             Return False
         End If
 
@@ -38,7 +38,7 @@ Public Class 日付管理
         Dim dtStart As Date
         Dim dtEnd As Date
 
-        If FncDate_Get(mintStartDate, dtStart) = False Or FncDate_Get(mintEndDate, dtEnd) = False Then
+        If Fnc開始終了_Get(dtStart, dtEnd) = False Then
             Return False
         End If
 
@@ -82,8 +82,12 @@ Public Class 日付管理
 
     End Function
 
-    Private Function FncDate_Get(ByVal intyyyymmdd As Integer, ByRef dtDate As Date) As Boolean
-        Return Date.TryParseExact(Format(intyyyymmdd, "00000000"), "yyyyMMdd", Nothing, Globalization.DateTimeStyles.None, dtDate)
+    ''' <summary>
+    ''' mintStartDate と mintEndDate を日付にする。どちらかが実在しない日付なら False。
+    ''' </summary>
+    Private Function Fnc開始終了_Get(ByRef dtStart As Date, ByRef dtEnd As Date) As Boolean
+        Return Date.TryParseExact(Format(mintStartDate, "00000000"), "yyyyMMdd", Nothing, Globalization.DateTimeStyles.None, dtStart) And
+               Date.TryParseExact(Format(mintEndDate, "00000000"), "yyyyMMdd", Nothing, Globalization.DateTimeStyles.None, dtEnd)
     End Function
 
 End Class
