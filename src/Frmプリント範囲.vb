@@ -106,7 +106,7 @@ Public Class Frmプリント範囲
 
         glngIni担当者 = modH7670DK.glngIni担当者
 
-        For intI = 1 To Math.Min(23, UBound(gudt項目Data))
+        For intI = 1 To 23
             With gudt項目Data(intI)
                 If .mintFlag = 1 Then
                     mlblName(intI).Text = Trim(.mstrName)
@@ -126,10 +126,10 @@ Public Class Frmプリント範囲
             End With
         Next
 
-        For intI = 1 To Math.Min(2, UBound(gudtチェックボックス項目Data))
+        For intI = 1 To 2
             Call subBox_Make(gudtチェックボックス項目Data(intI), intI)
         Next
-        For intI = 1 To Math.Min(3, UBound(gudtラジオボックス項目Data))
+        For intI = 1 To 3
             Call subBox_Make(gudtラジオボックス項目Data(intI), 10 + intI)
         Next
 
@@ -225,7 +225,7 @@ Public Class Frmプリント範囲
         Dim intI As Integer
         Dim txtFirst As NnsTextBox.NnsTextBox = Nothing
 
-        For intI = 1 To Math.Min(23, UBound(gudt項目Data))
+        For intI = 1 To 23
             If gudt項目Data(intI).mintFlag = 1 AndAlso mtxtFrom(intI).Enabled Then
                 If txtFirst Is Nothing OrElse mtxtFrom(intI).TabIndex < txtFirst.TabIndex Then
                     txtFirst = mtxtFrom(intI)
@@ -367,7 +367,7 @@ Public Class Frmプリント範囲
 
         Select Case intKey
             Case 3
-                For intI = 1 To Math.Min(23, UBound(gudt項目Data))
+                For intI = 1 To 23
                     If mtxtFrom(intI).Enabled Then mtxtFrom(intI).Text = ""
                     If mtxtTo(intI).Enabled Then mtxtTo(intI).Text = ""
                 Next
@@ -381,7 +381,7 @@ Public Class Frmプリント範囲
 
             Case Else
                 If mblnChk_Cancel = False Then
-                    For intI = 1 To Math.Min(23, UBound(gudt項目Data))
+                    For intI = 1 To 23
                         If Fnc入力チェック(intI) = False Then
                             Exit For
                         End If
