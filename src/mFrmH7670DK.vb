@@ -476,6 +476,7 @@ Public Class mFrmH7670DK
                 End With
                 sr.Close()
                 Me.Close()
+                End                     ' Mono ignores Close on the disabled form: End it as the other start errors do
             End Try
         Else
             ' When no file exists, the built-in defaults are saved to the path first and then

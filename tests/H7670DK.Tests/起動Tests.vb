@@ -37,6 +37,7 @@ Public Class 起動Tests
             File.WriteAllText(env.FncINI("H7670DK_仕訳データ作成.xml"), "<XmlData><Xmlタイトル>x</Xmlタイトル></XmlData>")
             env.sub起動()
             Assert.Contains("XMLファイル Open ERROR", env.Fncメッセージ())
+            Assert.True(env.Fnc終了待ち())
         End Using
     End Sub
 
