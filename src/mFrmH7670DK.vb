@@ -2042,9 +2042,10 @@ Public Class mFrmH7670DK
 
             End If
 
+            ' Type 3 has no entry for code 7, so code 7 falls back to 9999 (entry 27) there.
             If gItemData.intKubn = 3 And gItemData.intNKubn = 32 Then
                 Select Case gItemData.intCode
-                    Case 5, 6, 7, 15, 80
+                    Case 5, 6, 15, 80
                     Case Else
                         gItemData.intCodeS = 9999
                 End Select
