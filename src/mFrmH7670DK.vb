@@ -1608,6 +1608,8 @@ Public Class mFrmH7670DK
             ' C:\CSV\KEIRI-U.Work.
             gstrSendFile = Trim(.mstrHeaderNm1) & "\" & Trim(.mstrHeaderNm2) & "." & .mstrHeaderNm3
             gstrSendFile_Work = Trim(.mstrHeaderNm1) & "\" & Trim(.mstrHeaderNm2) & ".Work"
+            ' A first run creates the send folder, which the writers open their files in.
+            Directory.CreateDirectory(Trim(.mstrHeaderNm1))
 
         End With
 
@@ -1666,7 +1668,8 @@ Public Class mFrmH7670DK
             ' days the cutoff is 20230611.
             intHIDUKE = Format(Now.AddDays(CInt(.mstrHeaderNm4) * -1), "yyyyMMdd")
 
-            ' The backup folder must exist, or Directory.GetFiles throws.
+            ' A first run creates the backup folder, which Directory.GetFiles needs.
+            Directory.CreateDirectory(strGyoumu)
             For Each strFileGetName In Directory.GetFiles(strGyoumu, "*_" & strFile & "." & strsyuk)
 
                 ' The file name minus folder and suffix is the date; for example,

@@ -67,6 +67,9 @@ Public Class 仕訳作成Tests
         Using env = Fnc仕訳環境()
             Dim strSend = Path.Combine(env.mstrDir, "SEND", "KEIRI-U.CSV")
             Dim strBack = Path.Combine(env.mstrDir, "BACK", "20240301_KEIRI-U.CSV")
+            '初回：送信・バックアップのフォルダはまだ無い
+            Directory.Delete(Path.GetDirectoryName(strSend))
+            Directory.Delete(Path.GetDirectoryName(strBack))
             env.sub起動()
             env.sub入力("2024/03")
             Dim dtStart = Now.AddSeconds(-1)
