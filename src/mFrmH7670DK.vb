@@ -2569,7 +2569,7 @@ Public Class mFrmH7670DK
     End Function
 
     ''' <summary>
-    ''' Writes the send file and the dated backup with a rollback copy. If any step fails, the new
+    ''' Writes the send file and the dated backup with a rollback copy. If a write fails, the new
     ''' files are deleted and the .Work copies are restored.
     ''' </summary>
     Private Function Fnc対象データ書出() As Boolean
@@ -2608,11 +2608,13 @@ Public Class mFrmH7670DK
                     End If
 
                 Else
-                    Fnc対象データ書出 = False
+                    ' The current files are untouched until both copies exist, so nothing is
+                    ' rolled back.
+                    Return False
                 End If
 
             Else
-                Fnc対象データ書出 = False
+                Return False
             End If
 
         End With

@@ -112,6 +112,15 @@ Public Class 仕訳作成Tests
             End Using
             Assert.Equal("OLD", File.ReadAllText(strSend))
 
+            '.Work への写しに失敗した時（その名のフォルダに同名のファイルが残っている）は、今の送信ファイルを消さない
+            Dim strWork = Path.Combine(env.mstrDir, "SEND", "KEIRI-U.Work")
+            Directory.CreateDirectory(strWork)
+            File.WriteAllText(Path.Combine(strWork, "KEIRI-U.CSV"), "")
+            env.subキー("F12")
+            Assert.Contains("仕訳データ作成に失敗しました", env.Fncメッセージ())
+            Assert.Equal("OLD", File.ReadAllText(strSend))
+            Directory.Delete(strWork, True)
+
             env.subSQL("DROP TABLE SIRZT")
             env.subキー("F12")
             Assert.Contains("仕入合計取得：データを取得できませんでした。", env.Fncメッセージ())
