@@ -2802,6 +2802,9 @@ Public Class mFrmH7670DK
         End If
 
         If Fnc仕入データ_書出 = False Then
+            ' The backup stream is still open when the send file failed, and the rollback must
+            ' delete it.
+            Fs_BACK.Close()
             MsgBox("仕入仕訳書き出しできませんでした。")
             gobjCommDB.psbログ出力("仕入仕訳書き出しできませんでした。")
         End If
@@ -2901,6 +2904,9 @@ Public Class mFrmH7670DK
         End If
 
         If Fnc売上データ_書出 = False Then
+            ' The backup stream is still open when the send file failed, and the rollback must
+            ' delete it.
+            Fs_BACK.Close()
             MsgBox("売上仕訳書き出しできませんでした。")
             gobjCommDB.psbログ出力("売上仕訳書き出しできませんでした。")
         End If
