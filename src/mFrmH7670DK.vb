@@ -1026,32 +1026,32 @@ Public Class mFrmH7670DK
                 ' These row types are all posted as type 9 on the last day of the row's month.
                 ' Repeated rows therefore add into one line per supplier and month.
                 Case 1, 2, 11
-                    gItemData.intDate = FncNonthEnd_Get(gItemData.intDate)
+                    gItemData.intDate = FncMonthEnd_Get(gItemData.intDate)
 
                     gItemData.intKubn = 9
                     gItemData.intKingaku = CInt(Row("TKKEI")) + CInt(Row("TAXKKIN"))
                     Call subgdtbSiire_Work_Set()
                 Case 20
-                    gItemData.intDate = FncNonthEnd_Get(gItemData.intDate)
+                    gItemData.intDate = FncMonthEnd_Get(gItemData.intDate)
 
                     gItemData.intKubn = 9
                     gItemData.intKingaku = Row("TAXKIN")
                     Call subgdtbSiire_Work_Set()
                 Case 34, 35
-                    gItemData.intDate = FncNonthEnd_Get(gItemData.intDate)
+                    gItemData.intDate = FncMonthEnd_Get(gItemData.intDate)
 
                     gItemData.intKubn = 9
                     ' Types 34 and 35 are posted as negative amounts into the same type 9 line.
                     gItemData.intKingaku = CInt(Row("SKEI")) * -1
                     Call subgdtbSiire_Work_Set()
                 Case 21
-                    gItemData.intDate = FncNonthEnd_Get(gItemData.intDate)
+                    gItemData.intDate = FncMonthEnd_Get(gItemData.intDate)
 
                     gItemData.intKubn = 9
                     gItemData.intKingaku = Row("TKKEI")
                     Call subgdtbSiire_Work_Set()
                 Case 29
-                    gItemData.intDate = FncNonthEnd_Get(gItemData.intDate)
+                    gItemData.intDate = FncMonthEnd_Get(gItemData.intDate)
 
                     gItemData.intKubn = 9
                     gItemData.intKingaku = Row("TAXKKIN")
@@ -1068,20 +1068,20 @@ Public Class mFrmH7670DK
     ''' Returns the last day of the given month as yyyymmdd; for example, 20240215 gives 20240229.
     ''' The text form "yyyy/mm/dd" must parse as a date under the current culture, or CDate throws.
     ''' </summary>
-    Private Function FncNonthEnd_Get(ByVal intyyyymmdd As Integer) As Integer
+    Private Function FncMonthEnd_Get(ByVal intyyyymmdd As Integer) As Integer
 
         Dim dtdate As Date
         Dim intdate As Integer
         Dim intDay As Integer
 
-        FncNonthEnd_Get = 0
+        FncMonthEnd_Get = 0
 
         ' Int of the division drops the day; for example, 20240215 gives 202402.
         intdate = Int(intyyyymmdd / 100)
         dtdate = CDate(Format(intyyyymmdd, "0000/00/00"))
         intDay = Date.DaysInMonth(dtdate.Year, dtdate.Month)
 
-        FncNonthEnd_Get = intdate * 100 + intDay
+        FncMonthEnd_Get = intdate * 100 + intDay
 
     End Function
 
@@ -1723,11 +1723,11 @@ Public Class mFrmH7670DK
                 End If
 
             End With
-            If FncUriage_Fix_DataTabl_Get() = False Then
+            If FncUriage_Fix_DataTable_Get() = False Then
                 Fnc固定データ取得_Main = False
                 Exit Function
             Else
-                If FncSiire_Fix_DataTabl_Get() = False Then
+                If FncSiire_Fix_DataTable_Get() = False Then
                     Fnc固定データ取得_Main = False
                 End If
             End If
@@ -1738,13 +1738,13 @@ Public Class mFrmH7670DK
     ''' Builds the sales account mapping. The fields are KUBN, NKUBN, CODE, debit account, credit
     ''' account, tax type and remark.
     ''' </summary>
-    Private Function FncUriage_Fix_DataTabl_Get() As Boolean
+    Private Function FncUriage_Fix_DataTable_Get() As Boolean
         Dim intI As Integer
         Dim WHERE_SDATE(2) As Object
         Dim Row As DataRow
         Dim strWork() As String
 
-        FncUriage_Fix_DataTabl_Get = True
+        FncUriage_Fix_DataTable_Get = True
 
         ' The list position is stored as NO, and subgdtbUriage_Data_set picks sub-account rules by
         ' that NO. Renumbering or reordering entries changes the rules applied.
@@ -1843,14 +1843,14 @@ Public Class mFrmH7670DK
     ''' Builds the purchase account mapping keyed by line type alone. The fields are KUBN, debit
     ''' account, credit account, tax type and remark.
     ''' </summary>
-    Private Function FncSiire_Fix_DataTabl_Get() As Boolean
+    Private Function FncSiire_Fix_DataTable_Get() As Boolean
 
         Dim intI As Integer
         Dim WHERE_SDATE(0) As Object
         Dim Row As DataRow
         Dim strWork() As String
 
-        FncSiire_Fix_DataTabl_Get = True
+        FncSiire_Fix_DataTable_Get = True
 
         Siire_Fix(1) = "00001,2103,1103,0000,$[10]#[1]     "
         Siire_Fix(2) = "00002,3998,1103,0000,#[1]          "
@@ -2141,28 +2141,28 @@ Public Class mFrmH7670DK
 
             Case 4
                 ' Store codes 1 to 3 come from the store master. An unknown store gives 0.
-                RowUD("HOJYO1A") = FnctTenpo_Get(gItemData.intTenpo, 3)
-                RowUD("KOTEI1") = FnctTenpo_Get(gItemData.intTenpo, 1)
+                RowUD("HOJYO1A") = FncTenpo_Get(gItemData.intTenpo, 3)
+                RowUD("KOTEI1") = FncTenpo_Get(gItemData.intTenpo, 1)
 
             Case 5
                 RowUD("HOJYO1A") = 6
-                RowUD("KOTEI1") = FnctTenpo_Get(gItemData.intTenpo, 1)
+                RowUD("KOTEI1") = FncTenpo_Get(gItemData.intTenpo, 1)
 
             Case 6
-                RowUD("HOJYO1A") = FnctTenpo_Get(gItemData.intTenpo, 3)
-                RowUD("KOTEI1") = FnctTenpo_Get(gItemData.intTenpo, 1)
+                RowUD("HOJYO1A") = FncTenpo_Get(gItemData.intTenpo, 3)
+                RowUD("KOTEI1") = FncTenpo_Get(gItemData.intTenpo, 1)
 
             Case 7
                 RowUD("HOJYO1A") = 1
-                RowUD("KOTEI1") = FnctTenpo_Get(gItemData.intTenpo, 1)
+                RowUD("KOTEI1") = FncTenpo_Get(gItemData.intTenpo, 1)
 
             Case 8
                 RowUD("HOJYO1A") = 33
-                RowUD("KOTEI1") = FnctTenpo_Get(gItemData.intTenpo, 1)
+                RowUD("KOTEI1") = FncTenpo_Get(gItemData.intTenpo, 1)
 
             Case 9
                 RowUD("HOJYO1A") = gItemData.intCode
-                RowUD("KOTEI1") = FnctTenpo_Get(gItemData.intTenpo, 1)
+                RowUD("KOTEI1") = FncTenpo_Get(gItemData.intTenpo, 1)
 
             Case 10
                 RowUD("HOJYO1A") = gItemData.intCode
@@ -2170,11 +2170,11 @@ Public Class mFrmH7670DK
 
             Case 11
                 RowUD("HOJYO1A") = 1
-                RowUD("KOTEI1") = FnctTenpo_Get(gItemData.intTenpo, 2)
+                RowUD("KOTEI1") = FncTenpo_Get(gItemData.intTenpo, 2)
 
             Case 12
                 RowUD("HOJYO1A") = 2
-                RowUD("KOTEI1") = FnctTenpo_Get(gItemData.intTenpo, 2)
+                RowUD("KOTEI1") = FncTenpo_Get(gItemData.intTenpo, 2)
 
             Case 13
                 RowUD("BUMON1") = gItemData.intTenpo
@@ -2182,7 +2182,7 @@ Public Class mFrmH7670DK
 
             Case 20
                 RowUD("HOJYO1A") = 1
-                RowUD("KOTEI1") = FnctTenpo_Get(gItemData.intTenpo, 2)
+                RowUD("KOTEI1") = FncTenpo_Get(gItemData.intTenpo, 2)
 
             Case 21
                 RowUD("HOJYO1A") = gItemData.intTenpo
@@ -2194,32 +2194,32 @@ Public Class mFrmH7670DK
                 RowUD("KOTEI1") = 3
 
             Case 23
-                RowUD("HOJYO1A") = FnctTenpo_Get(gItemData.intTenpo, 3)
-                RowUD("KOTEI1") = FnctTenpo_Get(gItemData.intTenpo, 1)
+                RowUD("HOJYO1A") = FncTenpo_Get(gItemData.intTenpo, 3)
+                RowUD("KOTEI1") = FncTenpo_Get(gItemData.intTenpo, 1)
 
             Case 24
-                RowUD("HOJYO1A") = FnctTenpo_Get(gItemData.intTenpo, 3)
-                RowUD("KOTEI1") = FnctTenpo_Get(gItemData.intTenpo, 1)
+                RowUD("HOJYO1A") = FncTenpo_Get(gItemData.intTenpo, 3)
+                RowUD("KOTEI1") = FncTenpo_Get(gItemData.intTenpo, 1)
 
             Case 25
                 RowUD("HOJYO1A") = 1
-                RowUD("KOTEI1") = FnctTenpo_Get(gItemData.intTenpo, 1)
+                RowUD("KOTEI1") = FncTenpo_Get(gItemData.intTenpo, 1)
 
             Case 26
                 RowUD("HOJYO1A") = 33
-                RowUD("KOTEI1") = FnctTenpo_Get(gItemData.intTenpo, 1)
+                RowUD("KOTEI1") = FncTenpo_Get(gItemData.intTenpo, 1)
 
             Case 27
                 RowUD("HOJYO1A") = gItemData.intCode
-                RowUD("KOTEI1") = FnctTenpo_Get(gItemData.intTenpo, 1)
+                RowUD("KOTEI1") = FncTenpo_Get(gItemData.intTenpo, 1)
 
             Case 28
                 RowUD("HOJYO1A") = 1
-                RowUD("KOTEI1") = FnctTenpo_Get(gItemData.intTenpo, 2)
+                RowUD("KOTEI1") = FncTenpo_Get(gItemData.intTenpo, 2)
 
             Case 29
                 RowUD("HOJYO1A") = 2
-                RowUD("KOTEI1") = FnctTenpo_Get(gItemData.intTenpo, 1)
+                RowUD("KOTEI1") = FncTenpo_Get(gItemData.intTenpo, 1)
 
             Case 30
                 RowUD("BUMON1") = gItemData.intTenpo
@@ -2279,7 +2279,7 @@ Public Class mFrmH7670DK
                 End Select
 
             Case 40
-                RowUD("HOJYO2A") = FnctTenpo_Get(gItemData.intTenpo, 3)
+                RowUD("HOJYO2A") = FncTenpo_Get(gItemData.intTenpo, 3)
 
                 Select Case gItemData.intTenpo
 
@@ -2311,7 +2311,7 @@ Public Class mFrmH7670DK
                 End Select
 
             Case 42
-                RowUD("HOJYO2A") = FnctTenpo_Get(gItemData.intTenpo, 3)
+                RowUD("HOJYO2A") = FncTenpo_Get(gItemData.intTenpo, 3)
 
                 Select Case gItemData.intTenpo
 
@@ -2386,11 +2386,11 @@ Public Class mFrmH7670DK
     ''' Returns store code 1, 2 or 3 from gdtbTENPO_Sub. An unknown store or any other selector
     ''' gives 0.
     ''' </summary>
-    Private Function FnctTenpo_Get(intTenpo As Integer, intCD As Integer) As Integer
+    Private Function FncTenpo_Get(intTenpo As Integer, intCD As Integer) As Integer
 
         Dim WHERE_SDATE(0) As Object
         Dim RowTN As DataRow
-        FnctTenpo_Get = 0
+        FncTenpo_Get = 0
 
         WHERE_SDATE(0) = intTenpo
         RowTN = gdtbTENPO_Sub.Rows.Find(WHERE_SDATE)
@@ -2401,11 +2401,11 @@ Public Class mFrmH7670DK
             Select Case intCD
 
                 Case 1
-                    FnctTenpo_Get = RowTN("ZAIMU_CD1")
+                    FncTenpo_Get = RowTN("ZAIMU_CD1")
                 Case 2
-                    FnctTenpo_Get = RowTN("ZAIMU_CD2")
+                    FncTenpo_Get = RowTN("ZAIMU_CD2")
                 Case 3
-                    FnctTenpo_Get = RowTN("ZAIMU_CD3")
+                    FncTenpo_Get = RowTN("ZAIMU_CD3")
             End Select
 
         End If
@@ -2952,7 +2952,7 @@ Public Class mFrmH7670DK
     End Sub
 
     ''' <summary>
-    ''' Store account codes keyed by store code. FnctTenpo_Get reads ZAIMU_CD1 to 3 from here.
+    ''' Store account codes keyed by store code. FncTenpo_Get reads ZAIMU_CD1 to 3 from here.
     ''' </summary>
     Private Sub subTenpoSub_DataTable_Set()
 
