@@ -205,7 +205,7 @@ Public Class mFrmH7670DK
         gintIni端末 = gobjCommDB.Xml初期設定.Xml端末          '端末
         gstrIni端末名称 = gobjCommDB.Xml初期設定.Xml端末名称      '端末名称
         glngIni担当者 = gobjCommDB.Xml初期設定.Xml担当者          '担当者
-        gintInt複数起動 = gobjCommDB.Xml初期設定.Xml複数起動
+        gintIni複数起動 = gobjCommDB.Xml初期設定.Xml複数起動
         gstrIniオラクル = gobjCommDB.Xml初期設定.Xmlオラクル
         gstrIniCSV_READ_PATH = gobjCommDB.Xml初期設定.XmlCSV_READ_PATH        'add 2015/12/10
         gstrIniCSV_READ_PATHLast = gobjCommDB.Xml初期設定.XmlCSV_READ_PATHLast
@@ -426,10 +426,10 @@ Public Class mFrmH7670DK
     ''' </summary>
     Private Sub subCommand_処理()
 
-        If gudtCommandData(1).mstrConnand = "" Then        '
+        If gudtCommandData(1).mstrCommand = "" Then        '
             gint処理タイプ = 0
         Else
-            gint処理タイプ = Val(gudtCommandData(1).mstrConnand)               '処理ﾀｲﾌﾟ
+            gint処理タイプ = Val(gudtCommandData(1).mstrCommand)               '処理ﾀｲﾌﾟ
         End If
 
     End Sub
@@ -903,16 +903,16 @@ Public Class mFrmH7670DK
         For intI = 0 To strData.GetUpperBound(0)
             Select Case intI
                 Case 0                           'add 2015/07/22
-                    gudtCommandData(1).mstrConnand = strData(0)
+                    gudtCommandData(1).mstrCommand = strData(0)
                 Case 1
-                    gudtCommandData(2).mstrConnand = strData(1)
+                    gudtCommandData(2).mstrCommand = strData(1)
                 Case 2
-                    gudtCommandData(3).mstrConnand = strData(2)
+                    gudtCommandData(3).mstrCommand = strData(2)
                 Case 3
-                    gudtCommandData(4).mstrConnand = strData(3)
+                    gudtCommandData(4).mstrCommand = strData(3)
                     'add 2014/06/27 Start
                 Case 4
-                    gudtCommandData(5).mstrConnand = strData(4)
+                    gudtCommandData(5).mstrCommand = strData(4)
                     'add 2014/06/27 End
             End Select
         Next

@@ -39,7 +39,7 @@ Public Module modH7670DK
     Public gintIni端末 As Integer
     Public gstrIni端末名称 As String
     Public glngIni担当者 As Long
-    Public gintInt複数起動 As Integer
+    Public gintIni複数起動 As Integer
     Public gstrIniオラクル As String
     Public gstrIniCSV_READ_PATH As String
     Public gstrIniCSV_READ_PATHLast As String
@@ -94,7 +94,7 @@ Public Module modH7670DK
 
     '画面定義
     Public Structure udtCommandData
-        Public mstrConnand As String
+        Public mstrCommand As String
     End Structure
 
     Public Structure udt項目Data
