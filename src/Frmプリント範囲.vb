@@ -13,12 +13,12 @@ Public Class Frmプリント範囲
     Public Event Frmプリント範囲_TxtIn(ByVal e As Integer)
     Public Event Frmプリント範囲_Lost(ByVal e As Integer)
     Public Event Frmプリント範囲_Got(ByVal e As Integer)
-    Public Event Frmプリント範囲_Txtchg(ByVal e As Integer)
+    Public Event Frmプリント範囲_TxtChg(ByVal e As Integer)
     Public Event Frmプリント範囲_Rbn1Chg(ByVal e As Integer)
     Public Event Frmプリント範囲_Rbn2Chg(ByVal e As Integer)
     Public Event Frmプリント範囲_Rbn3Chg(ByVal e As Integer)
     Public Event Frmプリント範囲_Chk1Chg(ByVal e As Integer)
-    Public Event Frmプリント範囲_Chk2chg(ByVal e As Integer)
+    Public Event Frmプリント範囲_Chk2Chg(ByVal e As Integer)
 
     Public mcnnMate As Npgsql.NpgsqlConnection
     Public gobjCommDB As COMMDB
@@ -187,7 +187,7 @@ Public Class Frmプリント範囲
             Case 1
                 RaiseEvent Frmプリント範囲_Chk1Chg(intNo)
             Case 2
-                RaiseEvent Frmプリント範囲_Chk2chg(intNo)
+                RaiseEvent Frmプリント範囲_Chk2Chg(intNo)
             Case 11, 12, 13
                 If CType(sender, RadioButton).Checked = False Then
                     Exit Sub
@@ -273,7 +273,7 @@ Public Class Frmプリント範囲
     End Sub
 
     Private Sub subTxt_Chg(ByVal sender As Object, ByVal e As EventArgs)
-        RaiseEvent Frmプリント範囲_Txtchg(CInt(CType(sender, Control).Tag))
+        RaiseEvent Frmプリント範囲_TxtChg(CInt(CType(sender, Control).Tag))
     End Sub
 
     ''' <summary>

@@ -9,7 +9,7 @@ Public Class Frmモニター明細
 
     Public gintBaraType As Integer
     Public gintTABLE As Integer
-    Public gblnGeT明細 As Boolean
+    Public gblnGet明細 As Boolean
     Public gblnGet合計 As Boolean
     Public gblnFrmDisp As Boolean
     Public gintURTZT_Type As Integer                                    '9999 は全区分

@@ -296,12 +296,12 @@ Public Class mFrmH7670DK
             AddHandler .Frmプリント範囲_TxtIn, AddressOf gFrmプリント範囲_TxtIn
             AddHandler .Frmプリント範囲_Lost, AddressOf gFrmプリント範囲_Lost
             AddHandler .Frmプリント範囲_Got, AddressOf gFrmプリント範囲_Got
-            AddHandler .Frmプリント範囲_Txtchg, AddressOf gFrmプリント範囲_TxtChg
+            AddHandler .Frmプリント範囲_TxtChg, AddressOf gFrmプリント範囲_TxtChg
             AddHandler .Frmプリント範囲_Rbn1Chg, AddressOf gFrmプリント範囲_Rbn1Chg
             AddHandler .Frmプリント範囲_Rbn2Chg, AddressOf gFrmプリント範囲_Rbn2Chg
             AddHandler .Frmプリント範囲_Rbn3Chg, AddressOf gFrmプリント範囲_Rbn3Chg
             AddHandler .Frmプリント範囲_Chk1Chg, AddressOf gFrmプリント範囲_Chk1Chg
-            AddHandler .Frmプリント範囲_Chk2chg, AddressOf gFrmプリント範囲_Chk2Chg
+            AddHandler .Frmプリント範囲_Chk2Chg, AddressOf gFrmプリント範囲_Chk2Chg
 
             .mstr画面定義_File = mstr画面定義_File
 
@@ -700,7 +700,7 @@ Public Class mFrmH7670DK
         ' Splitting an empty command line still gives one empty element, so command slot 1 is
         ' always set.
         strwork = Split(mstrCommand, ",")
-        Call subＣｏｍｍａｎｄ項目定義変換処理(strwork)
+        Call subCommand項目定義変換処理(strwork)
 
     End Sub
 
@@ -895,7 +895,7 @@ Public Class mFrmH7670DK
     ''' Only the first five command-line fields are kept, in command slots 1 to 5. Any extra fields
     ''' are ignored.
     ''' </summary>
-    Private Sub subＣｏｍｍａｎｄ項目定義変換処理(ByVal strData() As String)
+    Private Sub subCommand項目定義変換処理(ByVal strData() As String)
 
         Dim intI As Integer
 
@@ -3564,7 +3564,7 @@ Public Class mFrmH7670DK
 
             .gintBaraType = 0
             .gintTABLE = 34
-            .gblnGeT明細 = False
+            .gblnGet明細 = False
             .gblnGet合計 = True
             .gblnFrmDisp = True
             .gintURTZT_Type = 9999
@@ -3614,7 +3614,7 @@ Public Class mFrmH7670DK
 
             .gintBaraType = 0
             .gintTABLE = 71
-            .gblnGeT明細 = False
+            .gblnGet明細 = False
             .gblnGet合計 = True
             .gblnFrmDisp = True
 
@@ -3664,7 +3664,7 @@ Public Class mFrmH7670DK
 
             .gintBaraType = 0
             .gintTABLE = 36
-            .gblnGeT明細 = False
+            .gblnGet明細 = False
             .gblnGet合計 = True
             .gblnFrmDisp = True
             .gintUriITAK_ON = 1
