@@ -1666,7 +1666,7 @@ Public Class mFrmH7670DK
 
             ' Cutoff date is today minus the retention days; for example, on 20240610 with 365
             ' days the cutoff is 20230611.
-            intHIDUKE = Format(Now.AddDays(CInt(.mstrHeaderNm4) * -1), "yyyyMMdd")
+            intHIDUKE = Format(Now.AddDays(intPERIOD * -1), "yyyyMMdd")
 
             ' A first run creates the backup folder, which Directory.GetFiles needs.
             Directory.CreateDirectory(strGyoumu)

@@ -234,7 +234,7 @@ Public Module modH7670DK
     Public gdtbSiire_Data As New DataTable
 
     Public gintUriFix As Integer = 55
-    Public Uriage_Fix(55) As String
+    Public Uriage_Fix(gintUriFix) As String
     Public Siire_Fix(9) As String
 
     Public gintYYYYMM As Integer
