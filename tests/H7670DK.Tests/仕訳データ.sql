@@ -1,4 +1,4 @@
--- F12 job test data: March 2024 rows in all four tables, with February and April rows that must not count.
+-- F12 test data: March 2024 rows in all four tables, with February and April rows that must not count.
 INSERT INTO TENPO (KAISYA, CD, ZAIMU_CD1, ZAIMU_CD2, ZAIMU_CD3) VALUES (1, 1, 11, 12, 13), (1, 3, 31, 32, 33);
 INSERT INTO KYAKU (KAISYA, CD, SYOKAISYA) VALUES (1, 500, 77);
 INSERT INTO SNAME (KAISYA, MAIN, SUB, VALUE1) VALUES (1, 46, 3, 45);
